@@ -1,0 +1,3 @@
+Public Class frmLoading
+    Inherits Form
+End Class

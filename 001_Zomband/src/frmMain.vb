@@ -1,0 +1,3 @@
+Public Class frmMain
+    Inherits Form
+End Class
