@@ -1,3 +1,5 @@
+Imports System.Linq
+
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -30,5 +32,43 @@ Module TestGame
         Z.Zombified = True
         Z.AIMode = CCharacter.EAI.Zombie
         Return Z
+    End Function
+End Module
+
+''' <summary>
+''' Drives the forms as a player would: the menu's buttons, the game window's keys, and OK on each
+''' dialog the game opens meanwhile.
+''' </summary>
+Module TestPlayer
+    Public Sub Answering(ByVal Action As Action)
+        Dim Answer As New Timer With {.Interval = 50}
+        AddHandler Answer.Tick, Sub()
+                                    For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If Dialog.Modal Then Dialog.DialogResult = DialogResult.OK
+                                    Next
+                                End Sub
+        Answer.Start()
+        Try
+            Action()
+        Finally
+            Answer.Dispose()
+        End Try
+    End Sub
+
+    Public Function NewGame() As frmMain
+        Setup()
+        myFrmMenu.Show()
+        Answering(AddressOf myFrmMenu.btnNewGame.PerformClick)
+        Return myFrmMain
+    End Function
+
+    ''' <summary>
+    ''' Clears the cell east of the player, so a step there works.
+    ''' </summary>
+    Public Function ClearEast(ByVal Game As frmMain) As CMap.CCell
+        Dim Cell As CMap.CCell = Game.Map.Cells(Game.Player.GetX + 1, Game.Player.GetY)
+        Cell.Tile = Game.Map.Tile_HardFloor
+        Cell.Character = Nothing
+        Return Cell
     End Function
 End Module
