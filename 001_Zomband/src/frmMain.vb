@@ -1,3 +1,5 @@
+Imports System.IO
+
 ''' <summary>
 ''' The game window: draws the map around the player with the status and the logs, and turns
 ''' keys into the player's actions. After each action that used the player's turn, the other
@@ -23,6 +25,10 @@ Public Class frmMain
     Friend Player As CCharacter
     Friend WithEvents Logs As CLogs
     Friend GameRegion As ERegion
+    ''' <summary>
+    ''' True once the player has seen a soldier and heard its story.
+    ''' </summary>
+    Friend SoldierMet As Boolean
 
     ''' <summary>
     ''' Moves on by the player's speed with each turn. Another character acts once for each
@@ -61,14 +67,46 @@ Public Class frmMain
         Player = New CCharacter("You", New CSymbol("@"c, Color.White), 10, 10, 10, 10, GetBaseItem("Human Hand"), GetBaseItem("Human Hand"))
         Player.AIMode = CCharacter.EAI.None
         Player.SaveDumpBeforeDeath = True
-        Logs = New CLogs
-        myClock = 0
-        txtStory.Clear()
-        txtCombat.Clear()
+        SoldierMet = False
 
         MakeRegion(ERegion.City)
         MessageBox.Show(IntroductionStory, Text)
-        Play()
+        Play(0)
+    End Sub
+
+    ''The one save file, beside the exe.
+    Friend Shared Function SaveFile() As String
+        Return App_Path() & "Zomband.sav"
+    End Function
+
+    Private Sub SaveGame()
+        Using S As New BinaryWriter(File.Create(SaveFile()))
+            S.Write(CByte(GameRegion))
+            S.Write(Logs.YouTurn)
+            S.Write(SoldierMet)
+            S.Write(Player.GetX)
+            S.Write(Player.GetY)
+            ' The map saves every character, the player among them, and every item.
+            Map.Save(S)
+        End Using
+        txtInfo.Text = "Game saved."
+    End Sub
+
+    ''Reads the save file in the order SaveGame writes it and goes on where the game was.
+    Public Sub LoadGame()
+        Dim Turn As Integer
+        Using S As New BinaryReader(File.OpenRead(SaveFile()))
+            GameRegion = CType(S.ReadByte(), ERegion)
+            Turn = S.ReadInt32()
+            SoldierMet = S.ReadBoolean()
+            Dim X As Integer = S.ReadInt32()
+            Dim Y As Integer = S.ReadInt32()
+            Map = New CMap
+            Map.Load(S)
+            Player = Map.Cells(X, Y).Character
+        End Using
+        Player.SaveDumpBeforeDeath = True
+        Play(Turn)
     End Sub
 
     ''Makes the region's map with its zombies, and puts the player near its west edge.
@@ -94,8 +132,12 @@ Public Class frmMain
         myFrmLoading.Hide()
     End Sub
 
-    Private Sub Play()
+    Private Sub Play(ByVal Turn As Integer)
+        Logs = New CLogs With {.YouTurn = Turn}
+        myClock = 0
         myCommand = Keys.None
+        txtStory.Clear()
+        txtCombat.Clear()
         Show()
         Redraw()
     End Sub
@@ -129,6 +171,18 @@ Public Class frmMain
         Dim Before As Integer = myClock
         myClock += Player.GetSpeed()
 
+        If Player.IsAlive() AndAlso Player.GetX = Map.GetUpperboundWidth Then
+            If GameRegion = ERegion.City Then
+                MessageBox.Show(SuburbsStory, Text)
+                MakeRegion(ERegion.Suburbs)
+                Redraw()
+            Else
+                MessageBox.Show(WinStory, Text)
+                EndGame()
+            End If
+            Return
+        End If
+
         If Player.IsAlive() Then
             For Each Other As CCharacter In InView()
                 ' Lower speed is faster: speed 5 acts twice while a player of speed 10 acts once.
@@ -143,6 +197,12 @@ Public Class frmMain
             MessageBox.Show(Player.GetDumpBeforeDeath(), "You have died")
             EndGame()
             Return
+        End If
+
+        If Not SoldierMet AndAlso InView().Exists(Function(Other) Other.AIMode = CCharacter.EAI.Soldier AndAlso Player.CanSee(Other)) Then
+            SoldierMet = True
+            MessageBox.Show(SoldierStory, Text)
+            MessageBox.Show(IntelligenceStory(), Text)
         End If
 
         Redraw()
@@ -190,6 +250,8 @@ Public Class frmMain
             Case Keys.R
                 myCommand = KeyData
                 txtInfo.Text = "Remove which? (Esc cancels)" & vbNewLine & vbNewLine & "p) Primary" & vbNewLine & "s) Secondary" & vbNewLine & "h) Head" & vbNewLine & "t) Torso" & vbNewLine & "l) Legs"
+            Case Keys.Control Or Keys.S
+                SaveGame()
         End Select
     End Sub
 

@@ -22,6 +22,15 @@ Public Class frmMenu
         myFrmMain.NewGame()
     End Sub
 
+    Private Sub btnLoadGame_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnLoadGame.Click
+        If Not IO.File.Exists(frmMain.SaveFile()) Then
+            MessageBox.Show("There is no saved game.", Text)
+            Return
+        End If
+        Hide()
+        myFrmMain.LoadGame()
+    End Sub
+
     Private Sub chkSoundEffects_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkSoundEffects.CheckedChanged
         PlaySoundEffects = chkSoundEffects.Checked
     End Sub
