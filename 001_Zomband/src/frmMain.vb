@@ -325,6 +325,7 @@ Public Class frmMain
         End If
 
         Dim List As New CItemList(Items)
+        Dim Row As Integer
         Dim Rows As New ListBox With {.Dock = DockStyle.Fill}
         Dim OK As New Button With {.Text = "Pick up", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
         Using Dialog As New Form With {.Text = "Pick up", .ClientSize = New Size(360, 240), .StartPosition = FormStartPosition.CenterParent, .ShowInTaskbar = False, .AcceptButton = OK}
@@ -332,10 +333,11 @@ Public Class frmMain
             List.List(Rows, Player)
             Rows.SelectedIndex = 0
             If Dialog.ShowDialog(Me) <> DialogResult.OK Then Return False
+            Row = Rows.SelectedIndex
         End Using
 
         ' From the last index down, so removing an item leaves the earlier indices in place.
-        Dim Indices As New List(Of Integer)(List.IndexToMasterListIndices(Rows.SelectedIndex))
+        Dim Indices As New List(Of Integer)(List.IndexToMasterListIndices(Row))
         Indices.Reverse()
         Dim PickedUp As Boolean
         For Each Index As Integer In Indices
