@@ -116,8 +116,8 @@ Public Class frmMain
         myFrmLoading.Refresh()
 
         Map = New CMap
-        ' The suburbs are at least as large as the city, so SetPosition can clear the player's
-        ' old coordinates on the new map.
+        ' The suburbs are at least as large as the city: SetPosition looks at the player's old
+        ' coordinates on the new map.
         If Region = ERegion.City Then Map.NewCity(150, 100) Else Map.NewSuburbia(200, 100)
         Map.PlaceHumanZombiesMoreEast(0.02, 0.1, 1)
         Map.PlaceCanineZombies(0.003)
