@@ -219,6 +219,10 @@ Public Class frmMain
 
     Public Sub DoKey(ByVal KeyData As Keys)
         If Player Is Nothing OrElse Not Player.IsAlive() Then Return
+        ' Shift or Ctrl pressed alone is no command, and must not answer a waiting prompt.
+        Select Case KeyData And Keys.KeyCode
+            Case Keys.ShiftKey, Keys.ControlKey, Keys.Menu : Return
+        End Select
 
         If myCommand <> Keys.None Then
             Dim Command As Keys = myCommand
