@@ -76,10 +76,10 @@ Public Class CAStar
 			Do While Not Synapses Is Nothing AndAlso Not Synapses.PreviousStep Is Nothing
 				If Synapses.Coordinate.X <> Synapses.PreviousStep.Coordinate.X AndAlso Synapses.Coordinate.Y <> Synapses.PreviousStep.Coordinate.Y Then
 					'diagonal
-					myReturn += 1.41 + myCost
+					myReturn += 1.41 + Synapses.myCost
 				Else
 					'adjacent
-					myReturn += 1 + myCost
+					myReturn += 1 + Synapses.myCost
 				End If
 				Synapses = Synapses.PreviousStep
 			Loop
@@ -271,6 +271,8 @@ Public Class CAStar
 				Console.WriteLine(Path.Count)
 			End If
 			If Not AllowPartialPath Then Return New List(Of CCoordinate)
+			' A partial path runs to the best step reached before the search stopped.
+			myReturn = LowestStep
 		End If
 
 		Do Until myReturn Is Nothing

@@ -716,7 +716,7 @@ Partial Public Class CCharacter
 
             ' Items are matched to the default by Name. One that shares the default's name is not
             ' added to the inventory. Returns True only when an item went to the inventory.
-            If myPrimary.Name <> myDefaultPrimary.Name Then
+            If myPrimary.Name <> CItem.GetItemName(myDefaultPrimary) Then
 
                 Inventory.Add(myPrimary)
                 ReturnValue = True
@@ -780,7 +780,7 @@ Partial Public Class CCharacter
         'If mySecondary is an item, then add it.
         If mySecondary IsNot Nothing Then
 
-            If mySecondary.Name <> myDefaultSecondary.Name Then
+            If mySecondary.Name <> CItem.GetItemName(myDefaultSecondary) Then
 
                 Inventory.Add(mySecondary)
                 ReturnValue = True
@@ -1087,16 +1087,18 @@ HasHitSomething:
             FMOD_PlaySoundEffect("Explosion")
 
             ' The blast covers a square of radius Item.Range, including the thrower if in range.
-            ' The explosive is used up and never placed on the map.
+            ' The explosive is used up and never placed on the map. A thrower killed by the blast
+            ' loses myMap, so the blast keeps its own reference to the map.
+            Dim Map As CMap = myMap
             For IX = TX - Item.Range To TX + Item.Range
 
                 For IY = TY - Item.Range To TY + Item.Range
 
-                    If myMap.InBounds(IX, IY) = True Then
+                    If Map.InBounds(IX, IY) = True Then
 
-                        If IsAlive(myMap.Cells(IX, IY).Character) = True Then
+                        If IsAlive(Map.Cells(IX, IY).Character) = True Then
 
-                            Victim = myMap.Cells(IX, IY).Character
+                            Victim = Map.Cells(IX, IY).Character
                             Damage = CInt(Item.Damage * TheRandom.NextDouble)
                             Damage = Victim.CalculateDamageAfterArmor(Damage)
                             Victim.AddHP(-Damage)
@@ -1108,6 +1110,7 @@ HasHitSomething:
                             Else
 
                                 Logs.AddStoryLog(GetLogName() + " kills " & Victim.GetName() & " by a throwing an explosive " & Item.Name & ".  The explosion inflicted " & Damage.ToString & ".")
+                                myKills += 1
 
                             End If
 
@@ -1505,8 +1508,9 @@ HasHitSomething:
             Return GetSecondary.AttackRating(Me, False)
         End If
 
-        ' With both or neither slots holding a non-default weapon, both slots are summed.
-        Return GetPrimary.AttackRating(Me, False) + GetSecondary.AttackRating(Me, False)
+        ' With both or neither slots holding a non-default weapon, both slots are summed. An empty
+        ' slot adds nothing.
+        Return If(GetPrimary() Is Nothing, 0, GetPrimary.AttackRating(Me, False)) + If(GetSecondary() Is Nothing, 0, GetSecondary.AttackRating(Me, False))
     End Function
 
     Public Function WieldingPrimaryWeapon() As Boolean
@@ -1546,9 +1550,9 @@ HasHitSomething:
 
         End If
 
-        ' Each block is weighted by its hit chance and then divided by 3. All three at 0.5 give
-        ' 0.5 / 3, about 0.167.
-        Return (HeadBlock + TorsoBlock + LegBlock) / 3
+        ' Each block is weighted by its hit chance, and the chances add up to 1. All three at 0.5
+        ' give 0.5.
+        Return (HeadBlock + TorsoBlock + LegBlock)
 
     End Function
 

@@ -286,11 +286,11 @@ Public Class CItem
                 If Character.GetPrimary Is Me Then
                     ' The other hand still holding its default item counts as wielding this one in
                     ' both hands.
-                    If Character.GetSecondary.Name = Character.GetDefaultSecondary.Name Then
+                    If GetItemName(Character.GetSecondary) = GetItemName(Character.GetDefaultSecondary) Then
                         StrAverageDamage = ((Character.GetStr * 2) / Weight)
                     End If
                 ElseIf Character.GetSecondary Is Me Then
-                    If Character.GetPrimary.Name = Character.GetDefaultPrimary.Name Then
+                    If GetItemName(Character.GetPrimary) = GetItemName(Character.GetDefaultPrimary) Then
                         StrAverageDamage = ((Character.GetStr * 2) / Weight)
                     End If
                 End If
@@ -307,11 +307,11 @@ Public Class CItem
 
             'handle doubling from two-handing
             If Character.GetPrimary Is Me Then
-                If Character.GetSecondary.Name = Character.GetDefaultSecondary.Name Then
+                If GetItemName(Character.GetSecondary) = GetItemName(Character.GetDefaultSecondary) Then
                     DxAverageAccuracy = ((Character.GetDex * 2) / Weight)
                 End If
             ElseIf Character.GetSecondary Is Me Then
-                If Character.GetPrimary.Name = Character.GetDefaultPrimary.Name Then
+                If GetItemName(Character.GetPrimary) = GetItemName(Character.GetDefaultPrimary) Then
                     DxAverageAccuracy = ((Character.GetDex * 2) / Weight)
                 End If
             End If

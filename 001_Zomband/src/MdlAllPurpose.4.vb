@@ -11,7 +11,11 @@ Partial Module MdlAllPurpose
         Private myShows As Integer
         Private myParentForm As Form
 
-        Private WithEvents myFadeTimer As Timer
+        Private WithEvents myFadeTimer As New Timer
+
+        Public Sub New()
+            Create()
+        End Sub
 
         Private Sub Create()
             AddHandler myFadeTimer.Tick, AddressOf FadeTimer_Tick
@@ -44,10 +48,10 @@ Partial Module MdlAllPurpose
             Dim myHeight As Integer, myWidth As Integer
 
             myLabel.Text = Text
-            Dim mySearchPos As Integer
+            Dim mySearchPos As Integer = -1
 
             ' Line count is one plus the number of line feeds, e.g. "a" & Lf & "b" gives 2. The
-            ' search starts at index 1, so a line feed at index 0 is not counted.
+            ' search starts at index 0, so an empty text gives 1.
             Do
                 ALine = ALine + 1
                 mySearchPos = myLabel.Text.IndexOf(ControlChars.Lf, mySearchPos + 1)
@@ -60,8 +64,7 @@ Partial Module MdlAllPurpose
             myHeight = myLabel.Height
             myLabel.AutoSize = False
 
-            ' Example: 3 lines with a measured height of 15 give 45.
-            myHeight = ALine * myHeight
+            ' The measured height already covers every line.
             myLabel.Width = myWidth
             myLabel.Height = myHeight
 
@@ -81,6 +84,8 @@ Partial Module MdlAllPurpose
             Dim myOldShowRegion As Rectangle = myShowRegion
 
             myShowRegion = Region
+            ' The form active now is the one the popup shows over.
+            myParentForm = Form.ActiveForm
 
             myFadeTimer.Start()
 
@@ -90,7 +95,7 @@ Partial Module MdlAllPurpose
 
         End Sub
 
-        Private Function GetCursorPosition()
+        Private Function GetCursorPosition() As Point
             Return Cursor.Position
         End Function
 

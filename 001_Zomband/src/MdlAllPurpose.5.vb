@@ -62,6 +62,9 @@ Partial Module MdlAllPurpose
         Dim myResult(myMemoryStream.Length - 1) As Byte
         myMemoryStream.Position = 0
         myMemoryStream.Read(myResult, 0, myMemoryStream.Length)
+        ' Closing the writer closes the crypto stream and the memory stream under it.
+        myStreamWriter.Close()
+        ICrypto.Dispose()
 
         ' One character per ciphertext byte via Chr, not Base64. StringToByteArray turns it back
         ' into bytes.

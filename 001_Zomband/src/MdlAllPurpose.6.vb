@@ -178,18 +178,19 @@ Partial Module MdlAllPurpose
 
     ''' <summary>
     ''' Collects remainders least significant first, then reverses them. 255 in base 16 gives "FF".
-    ''' Zero still runs once and gives "0".
+    ''' Zero still runs once and gives "0", and a negative number gets a minus sign: -255 gives "-FF".
     ''' </summary>
     Public Function DecToBaseN(ByVal value, ByVal outBase) As String
         Dim residuo As String, stack As String = ""
         Dim inBase As Integer = CInt(outBase)
-        Dim reg_in As Integer = CInt(value)
+        Dim reg_in As Integer = Math.Abs(CInt(value))
         Do
             residuo = reg_in Mod inBase
             reg_in = Int(reg_in / inBase)
             If CDbl(residuo) >= 10 Then residuo = Chr(65 + (CDbl(residuo) - 10))
             stack = stack & residuo
         Loop While reg_in
+        If CInt(value) < 0 Then stack &= "-"
         DecToBaseN = StrReverse(stack)
     End Function
 
@@ -370,7 +371,9 @@ Partial Module MdlAllPurpose
         End Sub
 
         Public Sub WaitLock()
-            Wait() : Lock()
+            ' Waits for 0 and locks in one atomic step, so two threads can't both enter.
+            Do While Threading.Interlocked.CompareExchange(myLocked, 1, 0) <> 0
+            Loop
         End Sub
 
         Public Sub Unlock()
@@ -477,9 +480,11 @@ Partial Module MdlAllPurpose
 
         Private Class CBuffer
             ''' <summary>
-            ''' Each buffer holds 300001 bytes (indexes 0 to 300000).
+            ''' Each buffer holds 300001 bytes (indexes 0 to 300000) and grows for a larger sound. It
+            ''' stays pinned, because an async or looping sound plays from it after PlaySound returns.
             ''' </summary>
             Private myBytes(300000) As Byte
+            Private myPin As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(myBytes, System.Runtime.InteropServices.GCHandleType.Pinned)
             Private mySize As Integer
 
             Private myEndTime As Date
@@ -495,7 +500,17 @@ Partial Module MdlAllPurpose
 
             Sub ReadStream(ByRef IOStream As System.IO.Stream)
                 mySize = IOStream.Length
+                If mySize > myBytes.Length Then
+                    myPin.Free()
+                    ReDim myBytes(mySize - 1)
+                    myPin = System.Runtime.InteropServices.GCHandle.Alloc(myBytes, System.Runtime.InteropServices.GCHandleType.Pinned)
+                End If
                 IOStream.Read(myBytes, 0, mySize)
+            End Sub
+
+            Protected Overrides Sub Finalize()
+                myPin.Free()
+                MyBase.Finalize()
             End Sub
 
             Sub Play(ByVal Flags As Integer)
@@ -556,8 +571,9 @@ Partial Module MdlAllPurpose
         End Function
 
         Public Function PlayWAVFromResource(ByRef IOStream As System.IO.Stream, ByVal Looping As Boolean) As Boolean
-            ' Always async. Looping adds SndLoop.
-            Return PlayWAVFromResource(IOStream, IIf(Looping = True, PlaySoundFlags.SndLoop, 0) Or PlaySoundFlags.SndAsync)
+            ' Always async. Looping adds SndLoop. The flags are an Integer, so the Flags overload is
+            ' chosen when this is built rather than looked up at run time.
+            Return PlayWAVFromResource(IOStream, CInt(IIf(Looping = True, PlaySoundFlags.SndLoop, 0)) Or PlaySoundFlags.SndAsync)
         End Function
 
         Public Function PlayWAVFromResource(ByRef ResourceManager As CResourceManager, ByRef ResourceName As String, ByVal Looping As Boolean) As Boolean

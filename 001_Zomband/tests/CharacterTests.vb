@@ -66,6 +66,30 @@ Public Class CharacterTests
         Assert.True(Near.GetHP < Near.GetMaximumHP)
         Assert.Equal(Far.GetMaximumHP, Far.GetHP)
         Assert.Empty(Map.Cells(8, 2).Items)
+
+        ' A thrower killed by its own blast leaves the rest of the blast to go on.
+        Dim Behind As CCharacter = Zombie(Map, 3, 3)
+        Thrower.SetHP(1)
+        Thrower.Inventory.Add(GetBaseItem("Fragmentation Grenade").Clone())
+        Thrower.ThrowInventoryItem(0, Map.Cells(2, 2), Logs)
+        Assert.False(Thrower.IsAlive)
+        Assert.True(Behind.GetHP < Behind.GetMaximumHP)
+    End Sub
+
+    <Fact>
+    Public Sub CharacterWithoutDefaultWeaponsRatesSwapsAndDropsWeapons()
+        Dim Map As CMap = FloorMap(3, 3)
+        Dim Bare As New CCharacter("Bare", New CSymbol("b"c, Color.White), 10, 10, 10, 10, Nothing, Nothing)
+        Bare.SetPosition(Map, 1, 1)
+        Assert.Equal(0, Bare.GetAttackRating())
+
+        Bare.WearAsPrimary(GetBaseItem("Hammer").Clone())
+        Assert.True(Bare.GetAttackRating() > 0)
+        Bare.WearAsSecondary(GetBaseItem("Hammer").Clone())
+        Bare.WearAsPrimary(GetBaseItem("Hammer").Clone())
+        Assert.Equal(1, Bare.Inventory.Count)
+        Bare.DropAll()
+        Assert.Equal(3, Map.Cells(1, 1).Items.Count)
     End Sub
 
     <Fact>
@@ -101,6 +125,25 @@ Public Class CharacterTests
         Next
         Assert.Contains("Tester(100%) attacks Tester", Logs.Log)
         Assert.True(CAStar.Distance2D(Z.GetX, Z.GetY, 7, 3) <= 1)
+    End Sub
+
+    <Fact>
+    Public Sub PathSearchCountsEachStepsOwnCostAndCanStopWithAPartialPath()
+        ' Column 1 is walled but for a costly cell at (1, 5) and a cheaper one four steps round at
+        ' (1, 9); the goal is far east.
+        Dim AStar As New CAStar
+        AddHandler AStar.InBounds, Sub(C As CAStar.CCoordinate, ByRef Value As Boolean) Value = C.X >= 0 AndAlso C.X <= 20 AndAlso C.Y >= 0 AndAlso C.Y <= 11
+        AddHandler AStar.CoordinatePassable, Sub(C As CAStar.CCoordinate, ByRef Value As Boolean) Value = C.X <> 1 OrElse C.Y = 5 OrElse C.Y = 9
+        AddHandler AStar.CoordinateCost, Sub(C As CAStar.CCoordinate, ByRef Cost As Single) Cost = If(C.X <> 1, 0, If(C.Y = 5, 100, 30))
+
+        Dim Path As List(Of CAStar.CCoordinate) = AStar.FindPath(0, 5, 20, 5, 10000, False, 100)
+        Assert.Contains(New CAStar.CCoordinate(1, 9), Path)
+        Assert.DoesNotContain(New CAStar.CCoordinate(1, 5), Path)
+        Assert.Equal(New CAStar.CCoordinate(20, 5), Path(Path.Count - 1))
+
+        Path = AStar.FindPath(0, 0, 20, 0, 10000, True, 2)
+        Assert.Equal(New CAStar.CCoordinate(0, 0), Path(0))
+        Assert.True(Path.Count > 1)
     End Sub
 
     <Fact>

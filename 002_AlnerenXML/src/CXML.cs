@@ -308,10 +308,14 @@ namespace Alneren.XML
 				XmlNode n = parent.SelectSingleNode(lvl.XPath);
 				if (n == null)
 				{
-					// A new element takes only the name, so asking for "item[3]" when none exists
-					// creates one item, not three.
-					n = myDocument.CreateElement(lvl.Name);
-					parent.AppendChild(n);
+					// Elements of the name are added until the index exists, so asking for "item[3]"
+					// when none exists creates three items and goes on from the third.
+					int count = parent.SelectNodes(lvl.Name).Count;
+					do
+					{
+						n = myDocument.CreateElement(lvl.Name);
+						parent.AppendChild(n);
+					} while (++count < lvl.Index);
 				}
 					
 				parent = n;

@@ -49,12 +49,14 @@ public class CXMLTests : IDisposable
 	}
 
 	[Fact]
-	public void CreatePathMakesOneElementForAMissingIndex()
+	public void WriteToAMissingIndexAddsElementsUpToItOnce()
 	{
 		CXML xml = Written();
-		xml.CreatePath("/root/item[5]/x");
-		Assert.Equal(3, xml.ElementCount("/root/item"));
-		Assert.Equal(1, xml.ElementCount("/root/item[3]/x"));
+		Assert.True(xml.WriteString("/root/item[5]/x", "fifth"));
+		Assert.True(xml.WriteString("/root/item[5]/x", "fifth"));
+		Assert.Equal(5, xml.ElementCount("/root/item"));
+		Assert.Equal("fifth", xml.ReadString("/root/item[5]/x"));
+		Assert.Equal(1, xml.ElementCount("/root/item/x"));
 	}
 
 	[Fact]
