@@ -230,8 +230,7 @@ Public Class CMap
             Height = SetHeight
         End Sub
         Public Function GetRectangle() As System.Drawing.Rectangle
-            Dim R As New System.Drawing.Rectangle(Left, Top, Width, Height)
-            Return R
+            Return New System.Drawing.Rectangle(Left, Top, Width, Height)
         End Function
     End Class
     Public Sub NewCity(ByVal Width As Integer, ByVal Height As Integer)
@@ -291,9 +290,6 @@ Public Class CMap
         Next I
     End Sub
     Private Function PlaceBuilding(ByVal Region As ERegion) As CBuilding
-        Dim I As Integer
-        Dim PX As Integer
-        Dim PY As Integer
         Dim P As Integer = 1
         Do
             ' The corner ranges from 0 to the upper bound minus one.
@@ -453,9 +449,6 @@ Public Class CMap
     Private Sub BuildDoors(ByVal Rectangle As Rectangle, ByVal Count As Integer)
         Dim P As Integer
         Dim Failure As Byte
-        Dim DoorCell As CCell
-        Dim DX As Integer
-        Dim DY As Integer
         Dim PX As Integer
         Dim PY As Integer
         Dim PC As Integer
@@ -522,7 +515,7 @@ Public Class CMap
                         If NBI.SpawnChance <= 1 Then
                             NumberOfItems = 1
                         Else
-                            NumberOfItems = CInt(CSng(TheRandom.Next Mod NBI.SpawnChance) + 1)
+                            NumberOfItems = CInt(TheRandom.Next Mod NBI.SpawnChance + 1)
                         End If
                         For M = 1 To NumberOfItems
                             Cells(PX, PY).Items.Add(NBI.Clone)
@@ -556,7 +549,7 @@ Public Class CMap
                         If NBI.SpawnChance <= 1 Then
                             NumberOfItems = 1
                         Else
-                            NumberOfItems = CInt(CSng(TheRandom.Next Mod NBI.SpawnChance) + 1)
+                            NumberOfItems = CInt(TheRandom.Next Mod NBI.SpawnChance + 1)
                         End If
                         For M = 1 To NumberOfItems
                             Cells(PX, PY).Items.Add(NBI.Clone)
@@ -575,7 +568,6 @@ Public Class CMap
         Dim RowI As Integer = Height \ 50
         Dim C1 As Integer
         Dim C2 As Integer
-        Dim C3 As Integer
         For RX As Integer = 1 To ColumnI
             C1 = RX * 50
             C2 = RX * 50 + 4
