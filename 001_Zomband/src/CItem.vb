@@ -320,9 +320,9 @@ Public Class CItem
         End If
 
         'cap dex
-        If DxAverageAccuracy > 1.25 Then DxAverageAccuracy = 1.25
+        If DxAverageAccuracy > CCharacter.AccuracyBonusMaximumBound Then DxAverageAccuracy = CCharacter.AccuracyBonusMaximumBound
         'cap str
-        If StrAverageDamage > 5 Then StrAverageDamage = 5
+        If StrAverageDamage > CCharacter.DamageBonusMaximumBound Then StrAverageDamage = CCharacter.DamageBonusMaximumBound
 
         'add up maxes (assume 5 str)
         Return CType(StrAverageDamage * Damage * 0.5 * Math.Min(((DxAverageAccuracy + Accuracy) / 2.0F), 1.0F), Integer)

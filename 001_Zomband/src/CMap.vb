@@ -68,7 +68,7 @@ Public Class CMap
                 ' Each cell gets this map as parent before loading. CCell.Load resolves tile
                 ' indexes through the parent's Tiles and passes the parent to CCharacter. A saved
                 ' tile index of -1 leaves the hard floor set here.
-                Cells(X, Y) = New CCell(Me, X, Y, Me.Tiles(0))
+                Cells(X, Y) = New CCell(Me, X, Y, Me.Tile_HardFloor)
                 Cells(X, Y).Load(S)
             Next Y
         Next X
@@ -234,7 +234,7 @@ Public Class CMap
         End Function
     End Class
     Public Sub NewCity(ByVal Width As Integer, ByVal Height As Integer)
-        Me.NewMap(Width, Height, Tiles(1))
+        Me.NewMap(Width, Height, Tile_Grass)
         Me.Peninsula()
         ' Roads are 5 cells wide and start every 30 cells. A width of 100 gives roads at X 30–34,
         ' 60–64 and 90–94. Only grass is paved, so water from Peninsula survives.
@@ -248,7 +248,7 @@ Public Class CMap
             For X As Integer = C1 To C2
                 For Y As Integer = 0 To Me.GetUpperboundHeight
                     If Me.InBounds(X, Y) Then
-                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tiles(0)
+                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
                     End If
                 Next Y
             Next X
@@ -259,7 +259,7 @@ Public Class CMap
             For Y As Integer = C1 To C2
                 For X As Integer = 0 To Me.GetUpperboundWidth
                     If Me.InBounds(X, Y) Then
-                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tiles(0)
+                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
                     End If
                 Next X
             Next Y
@@ -351,7 +351,7 @@ Public Class CMap
                         Cells(X, Y).Tile = Tile_Wall
                     End If
                 Else
-                    Cells(X, Y).Tile = Me.Tiles(0)
+                    Cells(X, Y).Tile = Me.Tile_HardFloor
                     If NumDividers > 0 Then
                         ' On even rows, cells whose X+Y is divisible by the divider count become
                         ' wall. With a count of 1, every even interior row is solid.
@@ -480,9 +480,9 @@ Public Class CMap
             If PC >= 6 Then
                 ' 70% of doors are closed, 30% are open.
                 If TheRandom.NextDouble < 0.7 Then
-                    Me.Cells(PX, PY).Tile = Me.Tiles(3)
+                    Me.Cells(PX, PY).Tile = Me.Tile_ClosedDoor
                 Else
-                    Me.Cells(PX, PY).Tile = Me.Tiles(4)
+                    Me.Cells(PX, PY).Tile = Me.Tile_OpenDoor
                 End If
                 P += 1
             End If
@@ -574,7 +574,7 @@ Public Class CMap
             For X As Integer = C1 To C2
                 For Y As Integer = 0 To Me.GetUpperboundHeight
                     If Me.InBounds(X, Y) Then
-                        If Me.Cells(X, Y).Tile Is Tiles(1) Then Me.Cells(X, Y).Tile = Tiles(0)
+                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
                     End If
                 Next Y
             Next X
@@ -585,7 +585,7 @@ Public Class CMap
             For Y As Integer = C1 To C2
                 For X As Integer = 0 To Me.GetUpperboundWidth
                     If Me.InBounds(X, Y) Then
-                        If Me.Cells(X, Y).Tile Is Tiles(1) Then Me.Cells(X, Y).Tile = Tiles(0)
+                        If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
                     End If
                 Next X
             Next Y
