@@ -74,94 +74,94 @@ Public Class CMap
         Next X
     End Sub
     Public Sub LoadMapSegment(ByVal Filename As String, ByVal CenterX As Integer, ByVal CenterY As Integer)
-        Dim C As CCell
-        Dim LoIC As Integer
-        Dim C3 As CCharacter
-        Dim MyLines() As String = System.IO.File.ReadAllLines(Filename)
+        Dim Cell As CCell
+        Dim ItemCount As Integer
+        Dim Soldier As CCharacter
+        Dim Lines() As String = System.IO.File.ReadAllLines(Filename)
         ' The first line's length sets the offset for every row. The product is rounded to even
         ' when stored as Integer: a 7-wide segment gives 3.5, which rounds to 4, and a 5-wide one
         ' gives 2.5, which rounds to 2.
-        Dim HalfLength As Integer = MyLines(0).Length * 0.5
-        Dim HalfHeight As Integer = MyLines.Length * 0.5
-        For Y As Integer = 0 To MyLines.Length - 1
-            For X As Integer = 0 To MyLines(Y).Length - 1
+        Dim HalfLength As Integer = Lines(0).Length * 0.5
+        Dim HalfHeight As Integer = Lines.Length * 0.5
+        For Y As Integer = 0 To Lines.Length - 1
+            For X As Integer = 0 To Lines(Y).Length - 1
                 ' There is no bounds check, so the whole segment must land inside the map or the
                 ' array access throws.
-                C = Cells(CenterX + X - HalfLength, CenterY + Y - HalfHeight)
+                Cell = Cells(CenterX + X - HalfLength, CenterY + Y - HalfHeight)
                 ' Characters not listed here leave the existing cell untouched, so they let the
                 ' terrain underneath show through.
-                Select Case MyLines(Y).Chars(X)
+                Select Case Lines(Y).Chars(X)
                     Case "H"c
-                        C.Tile = Tile_Wall
+                        Cell.Tile = Tile_Wall
                     Case "W"c
-                        C.Tile = Tile_Window
+                        Cell.Tile = Tile_Window
                     Case "h"c
-                        C.Tile = Tile_BarricadeWall
+                        Cell.Tile = Tile_BarricadeWall
                     Case "w"c
-                        C.Tile = Tile_BarricadeWindow
+                        Cell.Tile = Tile_BarricadeWindow
                     Case "D"c
-                        C.Tile = Tile_ClosedDoor
+                        Cell.Tile = Tile_ClosedDoor
                     Case "."c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                     Case ","c
-                        C.Tile = Tile_Grass
+                        Cell.Tile = Tile_Grass
                     Case "{"c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                         ' The upper bound of Random.Next is exclusive, giving 1 to 30 bullets.
-                        LoIC = TheRandom.Next(1, 31)
-                        For I As Integer = 1 To LoIC
-                            C.Items.Add(GetBaseItem("5.56 Bullet").Clone)
+                        ItemCount = TheRandom.Next(1, 31)
+                        For I As Integer = 1 To ItemCount
+                            Cell.Items.Add(GetBaseItem("5.56 Bullet").Clone)
                         Next I
                     Case "}"c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                         ' One or two rifles.
-                        LoIC = TheRandom.Next(1, 3)
-                        For I As Integer = 1 To LoIC
-                            C.Items.Add(GetBaseItem("M-16").Clone)
+                        ItemCount = TheRandom.Next(1, 3)
+                        For I As Integer = 1 To ItemCount
+                            Cell.Items.Add(GetBaseItem("M-16").Clone)
                         Next I
                     Case "f"c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                         Select Case TheRandom.Next Mod 3
                             Case 0
-                                LoIC = TheRandom.Next(1, 6)
-                                For I As Integer = 1 To LoIC
-                                    C.Items.Add(GetBaseItem("Meal, Ready-to-Eat").Clone)
+                                ItemCount = TheRandom.Next(1, 6)
+                                For I As Integer = 1 To ItemCount
+                                    Cell.Items.Add(GetBaseItem("Meal, Ready-to-Eat").Clone)
                                 Next I
                             Case 1
-                                LoIC = TheRandom.Next(1, 4)
-                                For I As Integer = 1 To LoIC
-                                    C.Items.Add(GetBaseItem("First Aid Box").Clone)
+                                ItemCount = TheRandom.Next(1, 4)
+                                For I As Integer = 1 To ItemCount
+                                    Cell.Items.Add(GetBaseItem("First Aid Box").Clone)
                                 Next I
                             Case 2
-                                LoIC = TheRandom.Next(1, 6)
-                                For I As Integer = 1 To LoIC
-                                    C.Items.Add(GetBaseItem("Water Bottle").Clone)
+                                ItemCount = TheRandom.Next(1, 6)
+                                For I As Integer = 1 To ItemCount
+                                    Cell.Items.Add(GetBaseItem("Water Bottle").Clone)
                                 Next I
                         End Select
                     Case "b"c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                         ' Remainders 0 and 1 give planks (40%), 2 and 3 give nails (40%), and 4
                         ' gives a hammer (20%).
                         Select Case TheRandom.Next Mod 5
                             Case 0, 1
-                                LoIC = TheRandom.Next(1, 11)
-                                For I As Integer = 1 To LoIC
-                                    C.Items.Add(GetBaseItem("Wood Plank").Clone)
+                                ItemCount = TheRandom.Next(1, 11)
+                                For I As Integer = 1 To ItemCount
+                                    Cell.Items.Add(GetBaseItem("Wood Plank").Clone)
                                 Next I
                             Case 2, 3
-                                LoIC = TheRandom.Next(1, 11)
-                                For I As Integer = 1 To LoIC
-                                    C.Items.Add(GetBaseItem("Nail").Clone)
+                                ItemCount = TheRandom.Next(1, 11)
+                                For I As Integer = 1 To ItemCount
+                                    Cell.Items.Add(GetBaseItem("Nail").Clone)
                                 Next I
                             Case 4
-                                C.Items.Add(GetBaseItem("Hammer").Clone)
+                                Cell.Items.Add(GetBaseItem("Hammer").Clone)
                         End Select
                     Case "P"c
-                        C.Tile = Tile_HardFloor
+                        Cell.Tile = Tile_HardFloor
                         ' At 0.33 every computed stat falls below its floor of 10 (for example 15
                         ' × 0.33 = 4.95), so the soldier has all stats at 10.
-                        C3 = CreateSoldier(0.33)
-                        C3.SetPosition(Me, C.GetX, C.GetY)
+                        Soldier = CreateSoldier(0.33)
+                        Soldier.SetPosition(Me, Cell.GetX, Cell.GetY)
                 End Select
             Next X
         Next Y
@@ -238,14 +238,14 @@ Public Class CMap
         Me.Peninsula()
         ' Roads are 5 cells wide and start every 30 cells. A width of 100 gives roads at X 30–34,
         ' 60–64 and 90–94. Only grass is paved, so water from Peninsula survives.
-        Dim ColumnI As Integer = Width \ 30
-        Dim RowI As Integer = Height \ 30
-        Dim C1 As Integer
-        Dim C2 As Integer
-        For RX As Integer = 1 To ColumnI
-            C1 = RX * 30
-            C2 = RX * 30 + 4
-            For X As Integer = C1 To C2
+        Dim RoadColumns As Integer = Width \ 30
+        Dim RoadRows As Integer = Height \ 30
+        Dim RoadStart As Integer
+        Dim RoadEnd As Integer
+        For RX As Integer = 1 To RoadColumns
+            RoadStart = RX * 30
+            RoadEnd = RX * 30 + 4
+            For X As Integer = RoadStart To RoadEnd
                 For Y As Integer = 0 To Me.GetUpperboundHeight
                     If Me.InBounds(X, Y) Then
                         If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
@@ -253,10 +253,10 @@ Public Class CMap
                 Next Y
             Next X
         Next RX
-        For RY As Integer = 1 To RowI
-            C1 = RY * 30
-            C2 = RY * 30 + 4
-            For Y As Integer = C1 To C2
+        For RY As Integer = 1 To RoadRows
+            RoadStart = RY * 30
+            RoadEnd = RY * 30 + 4
+            For Y As Integer = RoadStart To RoadEnd
                 For X As Integer = 0 To Me.GetUpperboundWidth
                     If Me.InBounds(X, Y) Then
                         If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
@@ -279,8 +279,8 @@ Public Class CMap
         ' A 100 × 100 map makes 1000 placement calls, each trying up to 255 spots. DoEvents keeps
         ' the form responsive meanwhile.
         For I As Integer = 1 To Width * Height * 0.1
-            Dim NB As CBuilding = Me.PlaceBuilding(ERegion.City)
-            If NB IsNot Nothing Then Buildings.Add(NB)
+            Dim NewBuilding As CBuilding = Me.PlaceBuilding(ERegion.City)
+            If NewBuilding IsNot Nothing Then Buildings.Add(NewBuilding)
             System.Windows.Forms.Application.DoEvents()
         Next I
         ' Doors are cut only after every building stands, so the passable-neighbour test in
@@ -321,7 +321,7 @@ Public Class CMap
         Return Nothing
     End Function
     Private Function BuildBuilding(ByVal Region As ERegion, ByVal Left As Integer, ByVal Top As Integer, ByVal Width As Integer, ByVal Height As Integer, ByVal AutoBuildDoors As Boolean) As CBuilding
-        Dim NB As New CBuilding(Left, Top, Width, Height)
+        Dim NewBuilding As New CBuilding(Left, Top, Width, Height)
         Dim X As Integer
         Dim NumRooms As Integer
         Dim NumDividers As Integer
@@ -364,10 +364,10 @@ Public Class CMap
         ' hard floor.
         If NumDividers = 0 Then
             For X = 1 To NumRooms
-                Me.BuildRoom(NB)
+                Me.BuildRoom(NewBuilding)
             Next X
         End If
-        If AutoBuildDoors Then Me.BuildDoors(NB.GetRectangle, TheRandom.Next(1, 5))
+        If AutoBuildDoors Then Me.BuildDoors(NewBuilding.GetRectangle, TheRandom.Next(1, 5))
         If Region = ERegion.City Then
             ' The shrunk rectangle maps the random offsets onto the interior only. X runs from
             ' Left+1 to Left+Width-1, missing both walls.
@@ -375,7 +375,7 @@ Public Class CMap
         Else
             Me.PlaceItems(Region, Left + 1, Top + 1, Width - 1, Height - 1)
         End If
-        Return NB
+        Return NewBuilding
     End Function
     ''' <summary>
     ''' Returning Nothing from a Rectangle function yields an empty rectangle.
@@ -498,27 +498,27 @@ Public Class CMap
         Dim M As Integer
         Dim PX As Integer
         Dim PY As Integer
-        Dim NBI As CItem
+        Dim BaseItem As CItem
         Dim NumberOfItems As Integer
         ' A single spawn category is drawn per call, so all items in one building share it.
-        Dim C As CSpawnCategory = GetRandomSpawnCategory(Region)
-        For I = 1 To CInt((Width * Height) * C.PercentageItems)
+        Dim Category As CSpawnCategory = GetRandomSpawnCategory(Region)
+        For I = 1 To CInt((Width * Height) * Category.PercentageItems)
             Dim P As Integer = 1
             Do
                 PX = Left + (TheRandom.Next Mod Width)
                 PY = Top + (TheRandom.Next Mod Height)
                 If Me.InBounds(PX, PY) AndAlso Cells(PX, PY).Tile.GetGroundPassable Then
-                    NBI = C.GetRandomBaseItem
+                    BaseItem = Category.GetRandomBaseItem
                     ' SpawnChance of 1 or less is a probability and yields one item. Above 1 the
                     ' roll always passes and a stack of copies is added, growing with SpawnChance.
-                    If TheRandom.NextDouble <= NBI.SpawnChance Then
-                        If NBI.SpawnChance <= 1 Then
+                    If TheRandom.NextDouble <= BaseItem.SpawnChance Then
+                        If BaseItem.SpawnChance <= 1 Then
                             NumberOfItems = 1
                         Else
-                            NumberOfItems = CInt(TheRandom.Next Mod NBI.SpawnChance + 1)
+                            NumberOfItems = CInt(TheRandom.Next Mod BaseItem.SpawnChance + 1)
                         End If
                         For M = 1 To NumberOfItems
-                            Cells(PX, PY).Items.Add(NBI.Clone)
+                            Cells(PX, PY).Items.Add(BaseItem.Clone)
                         Next M
                         Exit Do
                     End If
@@ -533,26 +533,26 @@ Public Class CMap
         Dim M As Integer
         Dim PX As Integer
         Dim PY As Integer
-        Dim NBI As CItem
+        Dim BaseItem As CItem
         Dim NumberOfItems As Integer
-        Dim C As CSpawnCategory = GetRandomSpawnCategory(Region)
+        Dim Category As CSpawnCategory = GetRandomSpawnCategory(Region)
         ' The item count is scaled by 1.5 at the west edge, falling linearly to 0.25 at the east
         ' edge. A building starting halfway across gets 0.875.
-        For I = 1 To CInt((Width * Height) * C.PercentageItems * (1.5 - 1.25 * (Left / Me.GetUpperboundWidth)))
+        For I = 1 To CInt((Width * Height) * Category.PercentageItems * (1.5 - 1.25 * (Left / Me.GetUpperboundWidth)))
             Dim P As Integer = 1
             Do
                 PX = Left + (TheRandom.Next Mod Width)
                 PY = Top + (TheRandom.Next Mod Height)
                 If Me.InBounds(PX, PY) AndAlso Cells(PX, PY).Tile.GetGroundPassable Then
-                    NBI = C.GetRandomBaseItem
-                    If TheRandom.NextDouble <= NBI.SpawnChance Then
-                        If NBI.SpawnChance <= 1 Then
+                    BaseItem = Category.GetRandomBaseItem
+                    If TheRandom.NextDouble <= BaseItem.SpawnChance Then
+                        If BaseItem.SpawnChance <= 1 Then
                             NumberOfItems = 1
                         Else
-                            NumberOfItems = CInt(TheRandom.Next Mod NBI.SpawnChance + 1)
+                            NumberOfItems = CInt(TheRandom.Next Mod BaseItem.SpawnChance + 1)
                         End If
                         For M = 1 To NumberOfItems
-                            Cells(PX, PY).Items.Add(NBI.Clone)
+                            Cells(PX, PY).Items.Add(BaseItem.Clone)
                         Next M
                         Exit Do
                     End If
@@ -564,14 +564,14 @@ Public Class CMap
     Public Sub NewSuburbia(ByVal Width As Integer, ByVal Height As Integer)
         Me.NewMap(Width, Height, Me.Tile_Grass)
         ' Suburban roads start every 50 cells and are 5 wide.
-        Dim ColumnI As Integer = Width \ 50
-        Dim RowI As Integer = Height \ 50
-        Dim C1 As Integer
-        Dim C2 As Integer
-        For RX As Integer = 1 To ColumnI
-            C1 = RX * 50
-            C2 = RX * 50 + 4
-            For X As Integer = C1 To C2
+        Dim RoadColumns As Integer = Width \ 50
+        Dim RoadRows As Integer = Height \ 50
+        Dim RoadStart As Integer
+        Dim RoadEnd As Integer
+        For RX As Integer = 1 To RoadColumns
+            RoadStart = RX * 50
+            RoadEnd = RX * 50 + 4
+            For X As Integer = RoadStart To RoadEnd
                 For Y As Integer = 0 To Me.GetUpperboundHeight
                     If Me.InBounds(X, Y) Then
                         If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
@@ -579,10 +579,10 @@ Public Class CMap
                 Next Y
             Next X
         Next RX
-        For RY As Integer = 1 To RowI
-            C1 = RY * 50
-            C2 = RY * 50 + 4
-            For Y As Integer = C1 To C2
+        For RY As Integer = 1 To RoadRows
+            RoadStart = RY * 50
+            RoadEnd = RY * 50 + 4
+            For Y As Integer = RoadStart To RoadEnd
                 For X As Integer = 0 To Me.GetUpperboundWidth
                     If Me.InBounds(X, Y) Then
                         If Me.Cells(X, Y).Tile Is Tile_Grass Then Me.Cells(X, Y).Tile = Tile_HardFloor
@@ -609,17 +609,17 @@ Public Class CMap
         ' Same random-walk thickness as Peninsula, but it raises ridges along the north and south
         ' edges instead of water.
         Dim D As Integer = 1
-        Dim Zs As Integer
+        Dim Depth As Integer
         For X As Integer = 0 To Me.GetUpperboundWidth
             Select Case TheRandom.Next Mod 4
                 Case 0 : D += 1
                 Case 1, 2 : D -= 1
             End Select
             If D < 0 Then D = 1
-            For Zs = 0 To D
-                Cells(X, Zs).Tile = Tile_Mountain
-                Cells(X, Me.GetUpperboundHeight - Zs).Tile = Tile_Mountain
-            Next Zs
+            For Depth = 0 To D
+                Cells(X, Depth).Tile = Tile_Mountain
+                Cells(X, Me.GetUpperboundHeight - Depth).Tile = Tile_Mountain
+            Next Depth
         Next X
         'Base
         Me.LoadMapSegment(MdlAllPurpose.App_Path & "Data\Fort.ztt", 30, Me.GetUpperboundHeight * 0.5)
@@ -640,11 +640,11 @@ Public Class CMap
     End Sub
     Private Sub PlaceTrees(ByVal Percentage As Single)
         ' A separate Random, so tree placement draws nothing from TheRandom.
-        Dim TmpR As New Random
+        Dim TreeRandom As New Random
         ' Picks can repeat or land on non-grass, so fewer trees than this count appear.
         For I As Integer = 1 To CSng((Me.GetUpperboundWidth + 1) * (Me.GetUpperboundHeight + 1) * Percentage)
-            Dim X As Integer = TmpR.Next Mod Me.GetUpperboundWidth
-            Dim Y As Integer = TmpR.Next Mod Me.GetUpperboundHeight
+            Dim X As Integer = TreeRandom.Next Mod Me.GetUpperboundWidth
+            Dim Y As Integer = TreeRandom.Next Mod Me.GetUpperboundHeight
             If Me.Cells(X, Y).Tile Is Me.Tile_Grass Then Me.Cells(X, Y).Tile = Me.Tile_Tree
         Next I
     End Sub
@@ -686,12 +686,12 @@ PH_Retry:
     Private Function CreateHumanZombie(ByVal Difficulty As Single) As CCharacter
         Dim ChrName As String = "Zombie"
         Dim ChrSymbol As New CSymbol("Z"c, Color.Lime)
-        Dim ChrSpeed As Integer = 5
-        ' Stats are floored at 5. Difficulty 0.3 gives strength 3, which becomes 5.
-        Dim ChrMaxStrength As Integer = Math.Max(5, 10 * Difficulty)
-        Dim ChrMaxEndurance As Integer = Math.Max(5, 12 * Difficulty)
-        Dim ChrMaxHealth As Integer = Math.Max(5, 20 * Difficulty)
-        Dim Chr As CCharacter = New CCharacter(ChrName, ChrSymbol, ChrSpeed, ChrMaxStrength, ChrMaxEndurance, ChrMaxHealth, GetBaseItem("Human Hand"), GetBaseItem("Human Hand"))
+        Dim ChrStr As Integer = 5
+        ' Stats are floored at 5. Difficulty 0.3 gives dexterity 3, which becomes 5.
+        Dim ChrDex As Integer = Math.Max(5, 10 * Difficulty)
+        Dim ChrAgi As Integer = Math.Max(5, 12 * Difficulty)
+        Dim ChrSta As Integer = Math.Max(5, 20 * Difficulty)
+        Dim Chr As CCharacter = New CCharacter(ChrName, ChrSymbol, ChrStr, ChrDex, ChrAgi, ChrSta, GetBaseItem("Human Hand"), GetBaseItem("Human Hand"))
         Chr.Zombified = True
         Chr.AIMode = CCharacter.EAI.Zombie
         Chr.WearAsPrimary(Me.CreateHumanZombie_PickWeapon(Difficulty))
@@ -703,11 +703,11 @@ PH_Retry:
     Private Function CreateSoldier(ByVal Difficulty As Single) As CCharacter
         Dim ChrName As String = "Soldier"
         Dim ChrSymbol As New CSymbol("P"c, Color.Green)
-        Dim ChrSpeed As Integer = Math.Max(10, 15 * Difficulty)
-        Dim ChrMaxStrength As Integer = Math.Max(10, 18 * Difficulty)
-        Dim ChrMaxEndurance As Integer = Math.Max(10, 15 * Difficulty)
-        Dim ChrMaxHealth As Integer = Math.Max(10, 12 * Difficulty)
-        Dim Chr As New CCharacter(ChrName, ChrSymbol, ChrSpeed, ChrMaxStrength, ChrMaxEndurance, ChrMaxHealth, GetBaseItem("Human Hand"), GetBaseItem("Human Hand"))
+        Dim ChrStr As Integer = Math.Max(10, 15 * Difficulty)
+        Dim ChrDex As Integer = Math.Max(10, 18 * Difficulty)
+        Dim ChrAgi As Integer = Math.Max(10, 15 * Difficulty)
+        Dim ChrSta As Integer = Math.Max(10, 12 * Difficulty)
+        Dim Chr As New CCharacter(ChrName, ChrSymbol, ChrStr, ChrDex, ChrAgi, ChrSta, GetBaseItem("Human Hand"), GetBaseItem("Human Hand"))
         For I As Integer = 1 To 90
             Chr.Inventory.Add(GetBaseItem("5.56 Bullet").Clone)
         Next I
@@ -768,11 +768,11 @@ PH_Retry:
     Private Function CreateCanineZombie(ByVal Difficulty As Single) As CCharacter
         Dim ChrName As String = "Zombie Canine"
         Dim ChrSymbol As New CSymbol("C"c, Color.Lime)
-        Dim ChrSpeed As Integer = Math.Max(5, 20 * Difficulty)
-        Dim ChrMaxStrength As Integer = Math.Max(5, 20 * Difficulty)
-        Dim ChrMaxEndurance As Integer = Math.Max(5, 20 * Difficulty)
-        Dim ChrMaxHealth As Integer = Math.Max(5, 20 * Difficulty)
-        Dim Chr As CCharacter = New CCharacter(ChrName, ChrSymbol, ChrSpeed, ChrMaxStrength, ChrMaxEndurance, ChrMaxHealth, GetBaseItem("Canine Teeth"), Nothing)
+        Dim ChrStr As Integer = Math.Max(5, 20 * Difficulty)
+        Dim ChrDex As Integer = Math.Max(5, 20 * Difficulty)
+        Dim ChrAgi As Integer = Math.Max(5, 20 * Difficulty)
+        Dim ChrSta As Integer = Math.Max(5, 20 * Difficulty)
+        Dim Chr As CCharacter = New CCharacter(ChrName, ChrSymbol, ChrStr, ChrDex, ChrAgi, ChrSta, GetBaseItem("Canine Teeth"), Nothing)
         Chr.Zombified = True
         Chr.AIMode = CCharacter.EAI.Zombie
         Return Chr
@@ -844,17 +844,17 @@ PH_Retry:
             Next I
         End Sub
         Public Sub Load(ByRef S As System.IO.BinaryReader)
-            Dim C As Integer
+            Dim ItemCount As Integer
             Dim I As Integer
-            Dim CI As Integer = S.ReadInt32
-            If CI > -1 Then Me.Tile = Me.myParent.Tiles(CI)
+            Dim TileIndex As Integer = S.ReadInt32
+            If TileIndex > -1 Then Me.Tile = Me.myParent.Tiles(TileIndex)
             If S.ReadBoolean Then
                 Me.Character = New CCharacter(S, myParent)
             Else
                 Me.Character = Nothing
             End If
-            C = S.ReadInt32
-            For I = 1 To C
+            ItemCount = S.ReadInt32
+            For I = 1 To ItemCount
                 ' Items are appended, so loading into a used cell keeps its old items.
                 Me.Items.Add(New CItem(S))
             Next I
