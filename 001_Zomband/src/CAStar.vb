@@ -67,40 +67,40 @@ Public Class CAStar
 		End Function
 
 		Private Function CostThusFar() As Single
-			Dim Synapses As CSearchStep
+			Dim ThisStep As CSearchStep
 			Dim myReturn As Single
 
-			Synapses = Me
+			ThisStep = Me
 			' The loop walks the whole chain back to the start on every call. The start step has
 			' no PreviousStep, so it adds nothing.
-			Do While Not Synapses Is Nothing AndAlso Not Synapses.PreviousStep Is Nothing
-				If Synapses.Coordinate.X <> Synapses.PreviousStep.Coordinate.X AndAlso Synapses.Coordinate.Y <> Synapses.PreviousStep.Coordinate.Y Then
+			Do While Not ThisStep Is Nothing AndAlso Not ThisStep.PreviousStep Is Nothing
+				If ThisStep.Coordinate.X <> ThisStep.PreviousStep.Coordinate.X AndAlso ThisStep.Coordinate.Y <> ThisStep.PreviousStep.Coordinate.Y Then
 					'diagonal
-					myReturn += 1.41 + Synapses.myCost
+					myReturn += 1.41 + ThisStep.myCost
 				Else
 					'adjacent
-					myReturn += 1 + Synapses.myCost
+					myReturn += 1 + ThisStep.myCost
 				End If
-				Synapses = Synapses.PreviousStep
+				ThisStep = ThisStep.PreviousStep
 			Loop
 
 			Return myReturn
 		End Function
 
 		Public Function GetDepth() As Single
-			Dim Synapses As CSearchStep
+			Dim ThisStep As CSearchStep
 			Dim myReturn As Single
 
-			Synapses = Me
-			Do While Not Synapses Is Nothing AndAlso Not Synapses.PreviousStep Is Nothing
-				If Synapses.Coordinate.X <> Synapses.PreviousStep.Coordinate.X AndAlso Synapses.Coordinate.Y <> Synapses.PreviousStep.Coordinate.Y Then
+			ThisStep = Me
+			Do While Not ThisStep Is Nothing AndAlso Not ThisStep.PreviousStep Is Nothing
+				If ThisStep.Coordinate.X <> ThisStep.PreviousStep.Coordinate.X AndAlso ThisStep.Coordinate.Y <> ThisStep.PreviousStep.Coordinate.Y Then
 					'diagonal
 					myReturn += 1.41
 				Else
 					'adjacent
 					myReturn += 1
 				End If
-				Synapses = Synapses.PreviousStep
+				ThisStep = ThisStep.PreviousStep
 			Loop
 
 			Return myReturn
@@ -160,12 +160,11 @@ Public Class CAStar
 		'closedList = list as found in A Star
 
 		Dim tick As Integer
-		Dim Test As CCoordinate
 		Dim X As Integer
 		Dim myReturn As CSearchStep
 		Dim LowestCost As Single
 		Dim LowestStep As CSearchStep
-		Dim Depth As Integer
+		Dim OpenIndex As Integer
 		Dim openList As SortedList(Of Integer, CSearchStep)
 		Dim closedList As SortedList(Of Integer, CSearchStep)
 		Dim Path As List(Of CCoordinate)
@@ -181,7 +180,6 @@ Public Class CAStar
 		Next X
 
 		tick = Environment.TickCount
-		Test = FromCoordinate
 
 		Path = New List(Of CCoordinate)
 		Path.Clear()
@@ -192,7 +190,7 @@ Public Class CAStar
 
 		'add starting cell to open list
 		myReturn = Nothing
-		AddToSortedList(openList, New CSearchStep(Me, Test, Nothing))
+		AddToSortedList(openList, New CSearchStep(Me, FromCoordinate, Nothing))
 
 		Do
 			'quit if open list is empty 
@@ -201,16 +199,16 @@ Public Class CAStar
 			'let the very best spot have the first choice
 			LowestCost = Single.MaxValue
 			LowestStep = Nothing
-			For Depth = 0 To openList.Values.Count - 1
+			For OpenIndex = 0 To openList.Values.Count - 1
 				' The cost is rounded to Integer before comparing. Because the test is strict,
 				' ties keep the first entry in key order, which is the lowest Y and then the
 				' lowest X.
-				NewCost = CInt(openList.Values.Item(Depth).GetCost(ToCoordinate))
+				NewCost = CInt(openList.Values.Item(OpenIndex).GetCost(ToCoordinate))
 				If NewCost < LowestCost Then
 					LowestCost = NewCost
-					LowestStep = openList.Values.Item(Depth)
+					LowestStep = openList.Values.Item(OpenIndex)
 				End If
-			Next Depth
+			Next OpenIndex
 
 			'switch it to the closed list
 			AddToSortedList(closedList, LowestStep)
