@@ -1258,7 +1258,6 @@ HasHitSomething:
         Dim HitChance As Single
         Dim Damage As Integer
         Dim Name As String
-        Dim Victim As CCharacter
 
         'So now our base chance is average of weapon and bonus.
         HitChance = (Weapon.Accuracy + BoundedAccuracyBonus) / 2 * GetTiredEfficiency()
@@ -1283,9 +1282,8 @@ HasHitSomething:
 
                 'Increase tiredness by the total damage taken.
 
-                Victim = Target
                 ' Tiredness rises by the damage left after armour, not the raw roll.
-                Victim.myTired += Damage
+                Target.myTired += Damage
 
                 'Remove the damage from the HP.
                 Target.AddHP(-Damage)
