@@ -32,7 +32,7 @@ Public Class CInventory
                 ' of one kind sit next to each other.
                 Result = x.Item.Symbol.Character.CompareTo(y.Item.Symbol.Character)
                 If Result = 0 Then
-                    Result = x.Item.Name.ToString.CompareTo(y.Item.Name)
+                    Result = x.Item.Name.CompareTo(y.Item.Name)
                     If Result = 0 Then
                         Result = x.Count.CompareTo(y.Count)
                         If Result = 0 Then
@@ -150,7 +150,7 @@ Public Class CInventory
         Dim i As Integer
         Dim TotalWeight As Single = 0
         For i = 0 To myList.Count - 1
-            TotalWeight += myList.Item(i).Item.Weight * myList.Item(i).Count & vbNewLine
+            TotalWeight += myList.Item(i).Item.Weight * myList.Item(i).Count
         Next
         Return TotalWeight
     End Function

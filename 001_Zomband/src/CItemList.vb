@@ -43,7 +43,7 @@ Public Class CItemList
             i = myFirstItem.Symbol.Character.CompareTo(other.myFirstItem.Symbol.Character)
             If i = 0 Then
                 'sort by item name
-                i = Name.ToString.CompareTo(other.Name)
+                i = Name.CompareTo(other.Name)
                 If i = 0 Then
                     i = myIndices.Count.CompareTo(other.myIndices.Count)
                 End If
