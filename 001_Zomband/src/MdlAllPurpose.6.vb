@@ -5,28 +5,28 @@ Partial Module MdlAllPurpose
     ''' <summary>
     ''' The "A" entry points pass strings in the system ANSI code page.
     ''' </summary>
-    Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpRetunedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lplFileName As String) As Integer
+    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
 
     Public Function GetFromINI(ByVal AppName As String, ByVal KeyName As String, ByVal FileName As String) As String
         Dim ReturnVal As Integer
 
-        Dim DefaultBuf As String
+        Dim Buffer As String
 
-        DefaultBuf = ""
+        Buffer = ""
 
         Dim i As Integer
         ' The API fills this 256-character buffer. A value is cut to 255 characters because nSize
         ' includes the terminating null.
         For i = 0 To 255
-            DefaultBuf = DefaultBuf & vbNullChar
+            Buffer = Buffer & vbNullChar
         Next i
 
         ' ReturnVal counts characters copied without the null. A missing key or file yields the ""
         ' default and a length of 0.
-        ReturnVal = GetPrivateProfileString(AppName, KeyName, "", DefaultBuf, Len(DefaultBuf), FileName)
-        GetFromINI = Left(DefaultBuf, ReturnVal)
+        ReturnVal = GetPrivateProfileString(AppName, KeyName, "", Buffer, Len(Buffer), FileName)
+        GetFromINI = Left(Buffer, ReturnVal)
     End Function
 
     Public Function App_Path() As String
@@ -70,38 +70,38 @@ Partial Module MdlAllPurpose
     End Function
 
     Public Function Quick2DDistance(ByVal FromX As Single, ByVal FromY As Single, ByVal ToX As Single, ByVal ToY As Single) As Single
-        Dim Num1 As Single, DeltaX As Single, DeltaY As Single
+        Dim Smallest As Single, DeltaX As Single, DeltaY As Single
 
         DeltaX = Math.Abs(FromX - ToX)
         DeltaY = Math.Abs(FromY - ToY)
 
         If DeltaX < DeltaY Then
-            Num1 = DeltaX
-        Else : Num1 = DeltaY
+            Smallest = DeltaX
+        Else : Smallest = DeltaY
         End If
 
         ' Approximates as max + 0.1875 × min. Deltas 3 and 4 give 4.5625 against a true 5, and a
         ' single-axis delta is exact.
-        Quick2DDistance = DeltaX + DeltaY - Num1 / 2 - Num1 / 4 - Num1 / 16
+        Quick2DDistance = DeltaX + DeltaY - Smallest / 2 - Smallest / 4 - Smallest / 16
     End Function
 
     Public Function Quick3DDistance(ByVal FromX As Single, ByVal FromY As Single, ByVal FromZ As Single, ByVal ToX As Single, ByVal ToY As Single, ByVal ToZ As Single) As Single
-        Dim Num1 As Single, DeltaX As Single, DeltaY As Single, DeltaZ As Single
+        Dim Smallest As Single, DeltaX As Single, DeltaY As Single, DeltaZ As Single
 
         DeltaX = Math.Abs(FromX - ToX)
         DeltaY = Math.Abs(FromY - ToY)
         DeltaZ = Math.Abs(FromZ - ToZ)
 
         If DeltaX < DeltaY Then
-            Num1 = DeltaX
-        Else : Num1 = DeltaY
+            Smallest = DeltaX
+        Else : Smallest = DeltaY
         End If
 
         ' Only the smallest of the three deltas is scaled down. Deltas 1, 1, 1 give 2.1875 against
         ' a true 1.732.
-        If DeltaZ < Num1 Then Num1 = DeltaZ
+        If DeltaZ < Smallest Then Smallest = DeltaZ
 
-        Quick3DDistance = DeltaX + DeltaY + DeltaZ - Num1 / 2 - Num1 / 4 - Num1 / 16
+        Quick3DDistance = DeltaX + DeltaY + DeltaZ - Smallest / 2 - Smallest / 4 - Smallest / 16
     End Function
 
     Public Function Real3DDistance(ByRef FromX As Single, ByRef FromY As Single, ByRef FromZ As Single, ByRef ToX As Single, ByRef ToY As Single, ByRef ToZ As Single) As Single
@@ -163,17 +163,17 @@ Partial Module MdlAllPurpose
     ''' base 16 gives 15 + 16 = 31. The result must fit an Integer.
     ''' </summary>
     Public Function BaseNToDec(ByVal value, ByVal inBase)
-        Dim i As Integer, palabra As String, Valor As String, reg_out As Integer = 0
-        palabra = StrReverse(UCase(value))
-        For i = 0 To Len(palabra) - 1
-            Valor = Mid(palabra, i + 1, 1)
-            If Not IsNumeric(Valor) Then
-                reg_out += (Asc(Valor) - 65 + 10) * inBase ^ i
+        Dim i As Integer, Reversed As String, Digit As String, Result As Integer = 0
+        Reversed = StrReverse(UCase(value))
+        For i = 0 To Len(Reversed) - 1
+            Digit = Mid(Reversed, i + 1, 1)
+            If Not IsNumeric(Digit) Then
+                Result += (Asc(Digit) - 65 + 10) * inBase ^ i
             Else
-                reg_out += inBase ^ i * CInt(Valor)
+                Result += inBase ^ i * CInt(Digit)
             End If
         Next
-        BaseNToDec = reg_out
+        BaseNToDec = Result
     End Function
 
     ''' <summary>
@@ -181,17 +181,17 @@ Partial Module MdlAllPurpose
     ''' Zero still runs once and gives "0", and a negative number gets a minus sign: -255 gives "-FF".
     ''' </summary>
     Public Function DecToBaseN(ByVal value, ByVal outBase) As String
-        Dim residuo As String, stack As String = ""
-        Dim inBase As Integer = CInt(outBase)
-        Dim reg_in As Integer = Math.Abs(CInt(value))
+        Dim Digit As String, Digits As String = ""
+        Dim Base As Integer = CInt(outBase)
+        Dim Remaining As Integer = Math.Abs(CInt(value))
         Do
-            residuo = reg_in Mod inBase
-            reg_in = Int(reg_in / inBase)
-            If CDbl(residuo) >= 10 Then residuo = Chr(65 + (CDbl(residuo) - 10))
-            stack = stack & residuo
-        Loop While reg_in
-        If CInt(value) < 0 Then stack &= "-"
-        DecToBaseN = StrReverse(stack)
+            Digit = Remaining Mod Base
+            Remaining = Int(Remaining / Base)
+            If CDbl(Digit) >= 10 Then Digit = Chr(65 + (CDbl(Digit) - 10))
+            Digits = Digits & Digit
+        Loop While Remaining
+        If CInt(value) < 0 Then Digits &= "-"
+        DecToBaseN = StrReverse(Digits)
     End Function
 
     Public Function HexToDec(ByRef Value As String) As Integer
@@ -237,7 +237,7 @@ Partial Module MdlAllPurpose
 
     Public Sub FileGetString(ByVal FileNumber As Integer, ByRef StoreString As String)
         Dim pieces As Integer
-        Dim tempstring As String = ""
+        Dim Piece As String = ""
 
         ' Reads the same layout FilePutString writes: an Integer count, then that many strings.
         FileGetObject(FileNumber, pieces)
@@ -245,8 +245,8 @@ Partial Module MdlAllPurpose
         StoreString = ""
 
         For i As Integer = 1 To pieces
-            FileGetObject(FileNumber, tempstring)
-            StoreString = StoreString & tempstring
+            FileGetObject(FileNumber, Piece)
+            StoreString = StoreString & Piece
         Next
     End Sub
 
