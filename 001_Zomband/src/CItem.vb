@@ -101,9 +101,9 @@ Public Class CItem
     ''' <summary>
     ''' Durability starts equal to MaximumDurability, so a new item is always undamaged.
     ''' </summary>
-    Public Sub New(ByVal SetName As String, ByRef SetSymbol As CSymbol, ByRef SetSpawnCategory As CSpawnCategory, ByVal SetSpawnChance As Single, ByVal SetPickUpByStack As Boolean, ByVal SetWeight As Single, ByVal SetDurability As Integer)
+    Public Sub New(ByVal SetName As String, ByRef SetSymbol As CSymbol, ByRef SetSpawnCategory As CSpawnCategory, ByVal SetSpawnChance As Single, ByVal SetPickUpAsStack As Boolean, ByVal SetWeight As Single, ByVal SetDurability As Integer)
         'for recursive normal item
-        New_Basic(SetName, SetSymbol, SetSpawnCategory, SetSpawnChance, SetPickUpByStack, SetWeight, SetDurability)
+        New_Basic(SetName, SetSymbol, SetSpawnCategory, SetSpawnChance, SetPickUpAsStack, SetWeight, SetDurability)
     End Sub
     Private Sub New_Basic(ByVal SetName As String, ByRef SetSymbol As CSymbol, ByRef SetSpawnCategory As CSpawnCategory, ByVal SetSpawnChance As Single, ByVal SetPickUpAsStack As Boolean, ByVal SetWeight As Single, ByVal SetDurability As Integer)
         Name = SetName
