@@ -355,9 +355,8 @@ namespace Alneren.XML
 		/// <param name="path">The path.</param>
 		public void ClearChildrenOf(CXPath path)
 		{
-			XmlNode n = null;
 			// The trailing slash is removed first, because XPath rejects a path that ends in "/".
-			n = myDocument.SelectSingleNode(path.ToStringWithoutLastSlash);
+			XmlNode n = myDocument.SelectSingleNode(path.ToStringWithoutLastSlash);
 			if (n == null) { return; }
 			// RemoveAll also drops the node's attributes, not only its child nodes.
 			n.RemoveAll();

@@ -169,30 +169,30 @@ namespace Alneren.XML
 		/// <param name="index">The index.</param>
 		public CLevel Level(int index)
 		{
-			// Walks slashes from the start until the index-th one past the leading slash; temp
+			// Walks slashes from the beginning until the index-th one past the leading slash; start
 			// marks where that level's text begins.
 			int slash = 0;
 
-			int count = 0;
-			int temp = 0;
+			int loc = 0;
+			int start = 0;
 			do
 			{
-				count++;
-				temp = count;
-				count = PrivatePath.IndexOf("/", count);
-				// When the index is beyond the last slash, the rest of the path after temp becomes
+				loc++;
+				start = loc;
+				loc = PrivatePath.IndexOf("/", loc);
+				// When the index is beyond the last slash, the rest of the path after start becomes
 				// the level.
-				if (count < 0) { break; }
+				if (loc < 0) { break; }
 				slash++;
 			} while (slash != index);
 
-			if (count<0)
+			if (loc<0)
 			{
-				return new CLevel(PrivatePath.Substring(temp, PrivatePath.Length - temp));
+				return new CLevel(PrivatePath.Substring(start, PrivatePath.Length - start));
 			}
 			else
 			{
-				return new CLevel(PrivatePath.Substring(temp, count - temp));
+				return new CLevel(PrivatePath.Substring(start, loc - start));
 			}			
 		}
 
