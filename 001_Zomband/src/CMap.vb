@@ -451,7 +451,7 @@ Public Class CMap
         Dim Failure As Byte
         Dim PX As Integer
         Dim PY As Integer
-        Dim PC As Integer
+        Dim PassableCount As Integer
         Do
             If TheRandom.Next Mod 2 = 0 Then
                 PX = (TheRandom.Next Mod Rectangle.Width) + Rectangle.Left
@@ -468,16 +468,16 @@ Public Class CMap
                     PX = Rectangle.Left + Rectangle.Width
                 End If
             End If
-            PC = 0
+            PassableCount = 0
             For X As Integer = PX - 1 To PX + 1
                 For Y As Integer = PY - 1 To PY + 1
-                    If Me.InBounds(X, Y) AndAlso Me.Cells(X, Y).Tile.GetGroundPassable Then PC += 1
+                    If Me.InBounds(X, Y) AndAlso Me.Cells(X, Y).Tile.GetGroundPassable Then PassableCount += 1
                 Next Y
             Next X
             ' Needs 6 passable cells in the 3×3 block. In a straight wall, the three wall cells
             ' are impassable, so all three cells on each side must be open. Corners and spots
             ' against other walls fail.
-            If PC >= 6 Then
+            If PassableCount >= 6 Then
                 ' 70% of doors are closed, 30% are open.
                 If TheRandom.NextDouble < 0.7 Then
                     Me.Cells(PX, PY).Tile = Me.Tile_ClosedDoor

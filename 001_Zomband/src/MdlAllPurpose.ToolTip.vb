@@ -44,7 +44,7 @@ Partial Module MdlAllPurpose
         End Sub
 
         Public Sub SetText(ByRef Text As String)
-            Dim ALine As Integer
+            Dim LineCount As Integer
             Dim myHeight As Integer, myWidth As Integer
 
             myLabel.Text = Text
@@ -53,7 +53,7 @@ Partial Module MdlAllPurpose
             ' Line count is one plus the number of line feeds, e.g. "a" & Lf & "b" gives 2. The
             ' search starts at index 0, so an empty text gives 1.
             Do
-                ALine = ALine + 1
+                LineCount = LineCount + 1
                 mySearchPos = myLabel.Text.IndexOf(ControlChars.Lf, mySearchPos + 1)
             Loop While mySearchPos >= 0
 
