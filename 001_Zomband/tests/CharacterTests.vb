@@ -3,32 +3,32 @@ Public Class CharacterTests
     Public Sub MoveStepsOpensDoorsAttacksBashesOrIsBlocked()
         Dim Map As CMap = FloorMap(6, 6)
         Dim Logs As New CLogs
-        Dim Me1 As CCharacter = Place(Map, 0, 0, 1000)
+        Dim Mover As CCharacter = Place(Map, 0, 0, 1000)
 
-        Assert.False(Me1.Move(7, True, Logs))
-        Assert.True(Me1.Move(3, False, Logs))
-        Assert.Equal(1, Me1.GetX)
-        Assert.Equal(1, Me1.GetY)
-        Assert.True(Me1.GetTirednessPercentage > 0)
+        Assert.False(Mover.Move(7, True, Logs))
+        Assert.True(Mover.Move(3, False, Logs))
+        Assert.Equal(1, Mover.GetX)
+        Assert.Equal(1, Mover.GetY)
+        Assert.True(Mover.GetTirednessPercentage > 0)
 
         Map.Cells(2, 1).Tile = Map.Tile_Wall
-        Assert.False(Me1.Move(2, True, Logs))
+        Assert.False(Mover.Move(2, True, Logs))
 
         Map.Cells(1, 2).Tile = Map.Tile_ClosedDoor
-        Assert.True(Me1.Move(4, False, Logs))
+        Assert.True(Mover.Move(4, False, Logs))
         Assert.Same(Map.Tile_OpenDoor, Map.Cells(1, 2).Tile)
-        Assert.Equal(1, Me1.GetY)
+        Assert.Equal(1, Mover.GetY)
 
         Map.Cells(0, 1).Tile = Map.Tile_BarricadeWindow
-        Assert.False(Me1.Move(6, False, Logs))
-        Assert.True(Me1.Move(6, True, Logs))
+        Assert.False(Mover.Move(6, False, Logs))
+        Assert.True(Mover.Move(6, True, Logs))
         Assert.Same(Map.Tile_HardFloor, Map.Cells(0, 1).Tile)
         Assert.Contains("breaks through", Logs.Log)
 
         Dim Other As CCharacter = Place(Map, 2, 2)
-        Assert.False(Me1.Move(3, False, Logs))
-        Assert.True(Me1.Move(3, True, Logs))
-        Assert.Equal(1, Me1.GetX)
+        Assert.False(Mover.Move(3, False, Logs))
+        Assert.True(Mover.Move(3, True, Logs))
+        Assert.Equal(1, Mover.GetX)
         Assert.Contains("attacks Tester", Logs.Log)
     End Sub
 
